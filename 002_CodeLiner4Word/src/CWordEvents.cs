@@ -1,0 +1,81 @@
+using System;
+using System.Runtime.CompilerServices;
+using System.Windows.Forms;
+using Microsoft.Office.Core;
+using MSWord = Microsoft.Office.Interop.Word;
+using VBA = Microsoft.VisualBasic;
+using VBAHelperWord;
+using VBIDEHelper;
+
+namespace CodeLiner4Word
+{
+    public partial class CWordEvents
+    {
+        private MSWord.Application WordApp
+        {
+            get => _WordApp;
+            set
+            {
+                if (_WordApp != null)
+                {
+                    ((MSWord.ApplicationEvents4_Event)_WordApp).DocumentOpen -= WordApp_DocumentOpen;
+                    ((MSWord.ApplicationEvents4_Event)_WordApp).NewDocument -= WordApp_NewDocument;
+                }
+                _WordApp = value;
+                if (_WordApp != null)
+                {
+                    ((MSWord.ApplicationEvents4_Event)_WordApp).DocumentOpen += WordApp_DocumentOpen;
+                    ((MSWord.ApplicationEvents4_Event)_WordApp).NewDocument += WordApp_NewDocument;
+                }
+            }
+        }
+
+        [AccessedThroughProperty("WordApp")]
+        private MSWord.Application _WordApp;
+        public CVBETWCmdHandler_Word MenuEvent;
+        public CommandBarControl CmdBarItem;
+
+        public CWordEvents()
+        {
+            WordApp = modGlobalsWord.clWordApp;
+        }
+
+        private const string TW_TAG = "DRADEVO_TAG";
+        private const string TW_BTN_CAPTION1 = "Add line numbers";
+        private const string TW_BTN_CAPTION2 = "Remove line numbers";
+        private const string TW_BTN_CAPTION21 = "Options for line numbering";
+        private const string TW_BTN_CAPTION3 = "About VBA Line Numbers with CodeLiner";
+
+        // ********************** public members, private methods ***********************
+        private bool CommandBarExists(ref CommandBars XlVbeCommandbars, string sName)
+        {
+            bool functionReturnValue;
+            // check if command bar exists
+            functionReturnValue = false;
+            VBA.Information.Err().Clear();
+            try
+            {
+                string tmpStr;
+                tmpStr = XlVbeCommandbars[sName].Name;
+                functionReturnValue = true;
+            }
+            catch (Exception ex)
+            {
+                VBA.Information.Err().Clear();
+                functionReturnValue = false;
+            }
+
+            return functionReturnValue;
+        }
+
+        private void WordApp_DocumentOpen(Microsoft.Office.Interop.Word.Document Doc)
+        {
+            SetupControls();
+        }
+
+        private void WordApp_NewDocument(Microsoft.Office.Interop.Word.Document Doc)
+        {
+            SetupControls();
+        }
+    }
+}
