@@ -6,5 +6,10 @@ Module modGlobalsCodeLiner
     ''' </summary>
     Public lPrjStartLineNum As Long = 0
 
+    ''' <summary>
+    ''' The Excel application that Connect hands over; the Excel jobs and the licence act on it.
+    ''' </summary>
+    Public XL As Microsoft.Office.Interop.Excel.Application
+
 
 End Module

@@ -4,8 +4,7 @@ using System.Windows.Forms;
 using Microsoft.Office.Core;
 using MSWord = Microsoft.Office.Interop.Word;
 using VBA = Microsoft.VisualBasic;
-using VBAHelperWord;
-using VBIDEHelper;
+using CodeLiner4;
 
 namespace CodeLiner4Word
 {
