@@ -185,10 +185,10 @@ L0:
 106:    Exit Sub
 
 L2:
-        ' Label 34 is the FindControl step; error 1004 there is reported as trust access to VBA
+        ' Label 26 covers the first read of VBE; error 6068 there is reported as trust access to VBA
         ' projects being off, so renumbering that label breaks this check. Other errors show a
         ' code built from Err.Number and Erl.
-        If Err.Number = 1004 And Erl = 34 Then
+        If Err.Number = 6068 And Erl = 26 Then
             'Erl ID must be in both source and compiled source.
             MsgBox("Your Excel security may be too restrictive for VBA Line Numbers with CodeLiner." & vbCrLf & _
                    "You must enable Trust Access to Visual Basic Projects before using VBA Line Numbers with CodeLiner." & vbCrLf & vbCrLf & _

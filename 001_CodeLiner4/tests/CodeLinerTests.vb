@@ -106,6 +106,17 @@ End Function"
     End Sub
 
     <Fact>
+    Public Sub Toolbar_TrustAccessOffShowsTrustGuidance()
+        Dim app As New Word.Application With {.AccessVBOM = False}
+        Call New Connect().OnConnection(app)
+
+        Using dlg As New Dialogs()
+            app.Documents.Add()
+            Assert.StartsWith("Your Excel security may be too restrictive", Assert.Single(dlg.Seen))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Add_NumbersProcedureLinesAcrossModulesOnce()
         Dim app = StartWord()
 

@@ -58,8 +58,8 @@ namespace CodeLiner4Word
             catch (Exception ex)
             {
                 VBA.CompilerServices.ProjectData.SetProjectError(ex);
-                // Error 1004 in the FindControl step means trust access to VBA projects is off.
-                if (VBA.Information.Err().Number == 1004 && iStep == 34)
+                // Error 6068 in the step that first reads VBE means trust access to VBA projects is off.
+                if (VBA.Information.Err().Number == 6068 && iStep == 26)
                 {
                     VBA.Interaction.MsgBox("Your Excel security may be too restrictive for VBA Line Numbers with CodeLiner." + VBA.Constants.vbCrLf +
                         "You must enable Trust Access to Visual Basic Projects before using VBA Line Numbers with CodeLiner." + VBA.Constants.vbCrLf + VBA.Constants.vbCrLf +

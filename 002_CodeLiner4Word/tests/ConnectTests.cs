@@ -24,5 +24,18 @@ namespace CodeLiner4Word.Tests
 
             Assert.Equal("Sub A()\r\n    x = 1\r\nEnd Sub", module.Lines(1, module.CountOfLines));
         }
+
+        [Fact]
+        public void NewDocument_TrustAccessOffShowsTrustGuidance()
+        {
+            var app = new MSWord.Application { AccessVBOM = false };
+            new Connect().OnConnection(app);
+
+            using (var dlg = new CodeLiner4.Tests.Dialogs())
+            {
+                app.Documents.Add();
+                Assert.StartsWith("Your Excel security may be too restrictive", Assert.Single(dlg.Seen));
+            }
+        }
     }
 }

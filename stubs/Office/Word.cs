@@ -2,6 +2,7 @@
 // documents live in memory, with only the members that CodeLiner4 calls.
 using System;
 using System.Collections.Generic;
+using System.Runtime.InteropServices;
 using Microsoft.Vbe.Interop;
 
 namespace Microsoft.Office.Interop.Word
@@ -25,7 +26,12 @@ namespace Microsoft.Office.Interop.Word
         public event ApplicationEvents4_NewDocumentEventHandler NewDocument;
 
         public Documents Documents { get; }
-        public VBE VBE { get; } = new VBE();
+        // Word's Trust Center option "Trust access to the VBA project object model", which lies outside its
+        // object model; a test may turn it off. Off, reading VBE fails as Word does, with error 6068.
+        public bool AccessVBOM { get; set; } = true;
+        internal readonly VBE vbe = new VBE();
+        public VBE VBE => AccessVBOM ? vbe
+            : throw new COMException("Programmatic access to Visual Basic Project is not trusted", unchecked((int)0x800A17B4));
         public System System { get; } = new System();
 
         internal void OnDocumentOpen(Document doc) => DocumentOpen?.Invoke(doc);
@@ -63,7 +69,7 @@ namespace Microsoft.Office.Interop.Word
 
         private Document NewDocument()
         {
-            var doc = new Document(app.VBE.NewProject());
+            var doc = new Document(app.vbe.NewProject());
             items.Add(doc);
             return doc;
         }
