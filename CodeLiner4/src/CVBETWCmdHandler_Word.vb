@@ -16,34 +16,31 @@ Public Class CVBETWCmdHandler_Word
     ' the VBE Window. Otherwise it can be ignored.
     Private Sub EvtHandler_Click(ByVal Ctrl As CommandBarButton, ByRef CancelDefault As Boolean) Handles EvtHandler.Click
 
-        Dim clXLTW As clsDradeVoCodeLines
-        Dim clX2XLTW As clsElviTiaCodeLines_Word
-        Dim cbA As CommandBarButton
+        Dim clCodeLines As clsDradeVoCodeLines
+        Dim clCodeLinesWord As clsElviTiaCodeLines_Word
 
 
-        clXLTW = New clsDradeVoCodeLines
-        clX2XLTW = New clsElviTiaCodeLines_Word
+        clCodeLines = New clsDradeVoCodeLines
+        clCodeLinesWord = New clsElviTiaCodeLines_Word
 
 502:    On Error GoTo L0
 520:
-513:    cbA = Ctrl
-
         'maybe by changing Caption we can just change the item name in VBE w/o recreating a new one
 514:    Select Case True
             ' Dispatch goes by caption prefix, so the captions in CWordEvents must keep starting
             ' with "Add ", "Remove ", "Option" and "About ". A caption that matches none does
             ' nothing.
-            Case cbA.Caption Like "Add *"
-515:            clX2XLTW.addCodeLines_Word(clWordAppTmp)
+            Case Ctrl.Caption Like "Add *"
+515:            clCodeLinesWord.addCodeLines_Word(clWordAppTmp)
 
-516:        Case cbA.Caption Like "Remove *"
-517:            clX2XLTW.removeCodeLines_Word(clWordAppTmp)
+516:        Case Ctrl.Caption Like "Remove *"
+517:            clCodeLinesWord.removeCodeLines_Word(clWordAppTmp)
 
-509:        Case cbA.Caption Like "Option*"
-511:            clXLTW.twCodeLinerOptions()
+509:        Case Ctrl.Caption Like "Option*"
+511:            clCodeLines.twCodeLinerOptions()
 
-518:        Case cbA.Caption Like "About *"
-519:            clXLTW.twContact()
+518:        Case Ctrl.Caption Like "About *"
+519:            clCodeLines.twContact()
         End Select
 
 505:    CancelDefault = True

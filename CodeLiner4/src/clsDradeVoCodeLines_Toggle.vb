@@ -16,7 +16,7 @@ Partial Public Class clsDradeVoCodeLines
         Dim vbp As VBIDE.VBProject
         Dim vbc As VBIDE.VBComponent
         Dim cm As VBIDE.CodeModule
-        Dim clX2XLTW As New clsElviTiaCodeLines_Word
+        Dim clCodeLinesWord As New clsElviTiaCodeLines_Word
         Dim lLine As Long
         Dim lLineNum As Long
         Dim sLine As String
@@ -27,7 +27,7 @@ Partial Public Class clsDradeVoCodeLines
         toggleCodeLines = False
 
         If bIsWord Then
-            vbp = clX2XLTW.vbpGetVBProject_Word(app)
+            vbp = clCodeLinesWord.vbpGetVBProject_Word(app)
         Else
             vbp = vbpGetVBProject()
         End If

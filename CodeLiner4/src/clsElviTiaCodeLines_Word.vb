@@ -34,21 +34,20 @@ Public Class clsElviTiaCodeLines_Word
     End Function
 
     Public Sub addCodeLines_Word(ByRef clWordAppTmp As Word.Application)
-        Dim clTW As New clsDradeVoCodeLines
+        Dim clCodeLines As New clsDradeVoCodeLines
 
         ' Existing numbers are removed first so that adding never numbers a line twice; the
         ' reminder runs only when both passes return True.
-        If clTW.toggleCodeLines(clWordAppTmp, clTW.DO_REMOVE_LINE_NUMBERS, True, False) _
-                            Then If clTW.toggleCodeLines(clWordAppTmp, clTW.DO_ADD_LINE_NUMBERS, True, False) _
+        If clCodeLines.toggleCodeLines(clWordAppTmp, clCodeLines.DO_REMOVE_LINE_NUMBERS, True, False) _
+                            Then If clCodeLines.toggleCodeLines(clWordAppTmp, clCodeLines.DO_ADD_LINE_NUMBERS, True, False) _
                             Then bHasValidLicenseReminder_wrapper_Word(clWordAppTmp)
 
     End Sub
 
     Public Sub removeCodeLines_Word(ByRef clWordAppTmp As Word.Application)
-        Dim clTW As New clsDradeVoCodeLines
-        Dim bResult As Boolean
+        Dim clCodeLines As New clsDradeVoCodeLines
 
-        bResult = clTW.toggleCodeLines(clWordAppTmp, clTW.DO_REMOVE_LINE_NUMBERS, True, False)
+        clCodeLines.toggleCodeLines(clWordAppTmp, clCodeLines.DO_REMOVE_LINE_NUMBERS, True, False)
 
     End Sub
 End Class
