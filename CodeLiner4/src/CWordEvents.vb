@@ -12,10 +12,10 @@ Public Class CWordEvents
 
     Public CmdBarItem As CommandBarControl
     Private Const TW_TAG As String = "DRADEVO_TAG"
-    Private Const TW_BTN_CAPTION1 As String = "Add line numbers"
-    Private Const TW_BTN_CAPTION2 As String = "Remove line numbers"
-    Private Const TW_BTN_CAPTION21 As String = "Options for line numbering"
-    Private Const TW_BTN_CAPTION3 As String = "About VBA Line Numbers with CodeLiner"
+    Private Const TW_BTN_CAPTION_ADD As String = "Add line numbers"
+    Private Const TW_BTN_CAPTION_REMOVE As String = "Remove line numbers"
+    Private Const TW_BTN_CAPTION_OPTIONS As String = "Options for line numbering"
+    Private Const TW_BTN_CAPTION_ABOUT As String = "About VBA Line Numbers with CodeLiner"
 
 
     Public Sub New()
@@ -27,7 +27,7 @@ Public Class CWordEvents
     ''' <summary>
     ''' Indexing a missing bar raises an error, which L0 turns into False.
     ''' </summary>
-    Private Function CommandBarExists(ByRef XlVbeCommandbars As CommandBars, ByVal sName As String) _
+    Private Function CommandBarExists(ByRef VbeCommandBars As CommandBars, ByVal sName As String) _
                                                                                                 As Boolean
 
         Dim sCommandBarName As String
@@ -45,7 +45,7 @@ Public Class CWordEvents
         '******************************************************************************
 
 602:    On Error GoTo L0
-604:    sCommandBarName = XlVbeCommandbars(sName).Name
+604:    sCommandBarName = VbeCommandBars(sName).Name
 605:    CommandBarExists = True
 
 606:    Exit Function
@@ -127,8 +127,8 @@ L0:
             On Error GoTo L0
             .FaceId = 213
             On Error GoTo 0
-            .Caption = TW_BTN_CAPTION1
-            .TooltipText = TW_BTN_CAPTION1
+            .Caption = TW_BTN_CAPTION_ADD
+            .TooltipText = TW_BTN_CAPTION_ADD
             .Tag = TW_TAG
         End With
 
@@ -138,8 +138,8 @@ L0:
             On Error GoTo L0
             .FaceId = 214
             On Error GoTo 0
-            .Caption = TW_BTN_CAPTION2
-            .TooltipText = TW_BTN_CAPTION2
+            .Caption = TW_BTN_CAPTION_REMOVE
+            .TooltipText = TW_BTN_CAPTION_REMOVE
             .Tag = TW_TAG
         End With
 
@@ -150,8 +150,8 @@ L0:
             On Error GoTo L0
             .FaceId = 611
             On Error GoTo 0
-            .Caption = TW_BTN_CAPTION21
-            .TooltipText = TW_BTN_CAPTION21
+            .Caption = TW_BTN_CAPTION_OPTIONS
+            .TooltipText = TW_BTN_CAPTION_OPTIONS
             .Tag = TW_TAG
         End With
 
@@ -162,8 +162,8 @@ L0:
             On Error GoTo L0
             .FaceId = 49
             On Error GoTo 0
-            .Caption = TW_BTN_CAPTION3
-            .TooltipText = TW_BTN_CAPTION3
+            .Caption = TW_BTN_CAPTION_ABOUT
+            .TooltipText = TW_BTN_CAPTION_ABOUT
             .Tag = TW_TAG
         End With
 

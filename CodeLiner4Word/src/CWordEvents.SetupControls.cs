@@ -44,10 +44,10 @@ namespace CodeLiner4Word
                 MenuEvent = new CVBETWCmdHandler_Word();
                 CommandBarControls CmdBarControlsTW = cbsTmp["ElviTia Tools"].Controls;
                 iStep = 58;
-                AddButton(CmdBarControlsTW, TW_BTN_CAPTION1, 213);
-                AddButton(CmdBarControlsTW, TW_BTN_CAPTION2, 214);
-                AddButton(CmdBarControlsTW, TW_BTN_CAPTION21, 611);
-                AddButton(CmdBarControlsTW, TW_BTN_CAPTION3, 49);
+                AddButton(CmdBarControlsTW, TW_BTN_CAPTION_ADD, 213);
+                AddButton(CmdBarControlsTW, TW_BTN_CAPTION_REMOVE, 214);
+                AddButton(CmdBarControlsTW, TW_BTN_CAPTION_OPTIONS, 611);
+                AddButton(CmdBarControlsTW, TW_BTN_CAPTION_ABOUT, 49);
 
                 // Office raises Click for every button sharing the same Tag, so hooking only the last
                 // button lets one handler serve all four; Ctrl tells them apart.

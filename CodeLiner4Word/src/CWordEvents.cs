@@ -40,13 +40,13 @@ namespace CodeLiner4Word
         }
 
         private const string TW_TAG = "DRADEVO_TAG";
-        private const string TW_BTN_CAPTION1 = "Add line numbers";
-        private const string TW_BTN_CAPTION2 = "Remove line numbers";
-        private const string TW_BTN_CAPTION21 = "Options for line numbering";
-        private const string TW_BTN_CAPTION3 = "About VBA Line Numbers with CodeLiner";
+        private const string TW_BTN_CAPTION_ADD = "Add line numbers";
+        private const string TW_BTN_CAPTION_REMOVE = "Remove line numbers";
+        private const string TW_BTN_CAPTION_OPTIONS = "Options for line numbering";
+        private const string TW_BTN_CAPTION_ABOUT = "About VBA Line Numbers with CodeLiner";
 
         // ********************** public members, private methods ***********************
-        private bool CommandBarExists(ref CommandBars XlVbeCommandbars, string sName)
+        private bool CommandBarExists(ref CommandBars VbeCommandBars, string sName)
         {
             bool functionReturnValue;
             // check if command bar exists
@@ -54,11 +54,10 @@ namespace CodeLiner4Word
             VBA.Information.Err().Clear();
             try
             {
-                string tmpStr;
-                tmpStr = XlVbeCommandbars[sName].Name;
+                _ = VbeCommandBars[sName].Name;
                 functionReturnValue = true;
             }
-            catch (Exception ex)
+            catch (Exception)
             {
                 VBA.Information.Err().Clear();
                 functionReturnValue = false;
