@@ -66,11 +66,8 @@ L0:
 
 28:
 51:
-        Dim vbeTmp As New Object
         Dim cbsTmp As CommandBars
         Dim cobTmp As CommandBar
-        Dim cbsOuterTW As CommandBar
-        Dim objClGlobalTW As New clsGlobalsWord
 
 26:     On Error GoTo L2 'crash if Option Explicit is commented out
 
@@ -82,8 +79,7 @@ L0:
             'there is at least 1 document in WordApp which we need so we can use the VBE
         End If
 
-        vbeTmp = clWordApp.VBE
-        cbsTmp = vbeTmp.CommandBars
+        cbsTmp = clWordApp.VBE.CommandBars
         ' An existing toolbar means the buttons are already there, so repeated document events add
         ' nothing.
         If CommandBarExists(cbsTmp, "ElviTia Tools") Then
@@ -107,6 +103,8 @@ L0:
 900:    If CommandBarExists(cbsTmp, "ElviTia Tools") Then
 52:         cobTmp = cbsTmp("ElviTia Tools")
 901:    Else
+            ' The fourth argument True makes the toolbar temporary, so it is rebuilt on later
+            ' sessions.
 902:        cobTmp = cbsTmp.Add("ElviTia Tools", MsoBarPosition.msoBarTop, , True)
 903:    End If
 
@@ -114,10 +112,7 @@ L0:
 
 50:     MenuEvent = New CVBETWCmdHandler_Word
 
-54:     cbsOuterTW = cbsTmp("ElviTia Tools")
-        ' The fourth argument True makes the toolbar temporary, so it is rebuilt on later
-        ' sessions.
-        CmdBarControlsTW = cbsOuterTW.Controls
+54:     CmdBarControlsTW = cobTmp.Controls
 
 58:     CmdBarItem = CmdBarControlsTW.Add(MsoControlType.msoControlButton)
 60:     With CmdBarItem

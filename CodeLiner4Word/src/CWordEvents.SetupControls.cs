@@ -42,7 +42,7 @@ namespace CodeLiner4Word
 
                 iStep = 50;
                 MenuEvent = new CVBETWCmdHandler_Word();
-                CommandBarControls CmdBarControlsTW = cbsTmp["ElviTia Tools"].Controls;
+                CommandBarControls CmdBarControlsTW = cobTmp.Controls;
                 iStep = 58;
                 AddButton(CmdBarControlsTW, TW_BTN_CAPTION_ADD, 213);
                 AddButton(CmdBarControlsTW, TW_BTN_CAPTION_REMOVE, 214);
