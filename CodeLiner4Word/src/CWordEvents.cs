@@ -1,6 +1,5 @@
 using System;
 using System.Runtime.CompilerServices;
-using System.Windows.Forms;
 using Microsoft.Office.Core;
 using MSWord = Microsoft.Office.Interop.Word;
 using VBA = Microsoft.VisualBasic;

@@ -1,7 +1,4 @@
-using System.Windows.Forms;
-using Microsoft.Office.Core;
 using MSWord = Microsoft.Office.Interop.Word;
-using VB = Microsoft.Vbe.Interop;
 
 namespace CodeLiner4Word
 {
